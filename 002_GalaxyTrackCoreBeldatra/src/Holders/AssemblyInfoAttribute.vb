@@ -1,0 +1,11 @@
+Namespace Holders
+  Friend Class AssemblyInfoAttribute
+    Inherits Attribute
+
+    Public Sub New(str As String)
+
+    End Sub
+
+  End Class
+
+End Namespace
