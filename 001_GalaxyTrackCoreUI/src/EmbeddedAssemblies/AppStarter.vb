@@ -46,7 +46,7 @@ Friend NotInheritable Class AppStarter
     End Function
 
     Protected Overrides Sub OnCreateMainForm()
-        Me.MainForm = New GalaxyTrack_Core_UI.MainForm()
+        Me.MainForm = New GalaxyTrack_Core_UI.frmMain()
     End Sub
 
     ''' <summary>

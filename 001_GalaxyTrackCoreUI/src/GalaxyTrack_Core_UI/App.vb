@@ -40,5 +40,19 @@ Public Class App
             Log(NorthernApex.Logger.LogLevel.Error, "Failed to save configuration", ex)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Reads the settings file again, so changes written since the start are in force.
+    ''' </summary>
+    Public Shared Sub LoadConfiguration()
+        Configuration.Read()
+    End Sub
+
+    ''' <summary>
+    ''' The settings hold no log level, so the given one is used.
+    ''' </summary>
+    Public Shared Function GetLogLevel(ByVal DefaultLevel As RenleTro.Logger.LogLevel) As RenleTro.Logger.LogLevel
+        Return DefaultLevel
+    End Function
 End Class
 End Namespace

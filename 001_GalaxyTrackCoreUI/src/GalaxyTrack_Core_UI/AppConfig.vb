@@ -53,7 +53,7 @@ Public Class AppConfig
     ''' <summary>
     ''' Rectangle is a structure and can't be a Const, so a ReadOnly field holds it instead.
     ''' </summary>
-    Private ReadOnly DefaultBounds As Rectangle = New Rectangle(12, 16, 20, 24)
+    Private ReadOnly DefaultBounds As Rectangle = Rectangle.Empty
 
     ''' <summary>The window state of the application</summary>
     Public Property WindowState As FormWindowState
@@ -72,7 +72,7 @@ Public Class AppConfig
 
 #Region "Advanced Configuration"
 
-    Private Const DefaultBaseEndpointName As String = "NetNamedPipeBinding_IGalaxyTrackCoreUIService"
+    Private Const DefaultBaseEndpointName As String = "NetTcpBinding_IGalaxyTrackCoreUIService"
 
     Private Const DefaultServerAddress As String = "127.0.0.1"
 
@@ -81,6 +81,13 @@ Public Class AppConfig
     Private Const DefaultServerName As String = ""
 
     Public Property BaseEndpointName As String
+
+    ''' <summary>The UI service's address on the host named by the defaults above.</summary>
+    Public ReadOnly Property ServiceAddress As String
+        Get
+            Return String.Format("net.tcp://{0}:{1}/GalaxyTrackCoreUIService{2}", DefaultServerAddress, DefaultServerPort, DefaultServerName)
+        End Get
+    End Property
 
 #End Region
 
@@ -98,7 +105,7 @@ Public Class AppConfig
 
         ' *** Assign a new Configuration Provider
         Dim provider = New ConfigurationFileConfigurationProvider(Of AppConfig)() With {
-            .AppName = sectionName,
+            .ConfigurationSection = sectionName,
             .ConfigurationFile = IO.Path.Combine(AppDataPaths.GetAppDataFolder(), ApplicationName & ".xml"),
             .EncryptionKey = "ENCRYPTION_KEY_PLACEHOLDER"
 }

@@ -19,7 +19,7 @@ Public Class DBManager
         Dim cl As GalaxyTrackCoreUIClient = Nothing
 
         Try
-            cl = New GalaxyTrackCoreUIClient(instcntx, App.Configuration.ServiceEndpointName)
+            cl = New GalaxyTrackCoreUIClient(instcntx, App.Configuration.BaseEndpointName)
             Lst = cl.GetStationList
             ' Close is reached only after the service call returns; any exception skips it and the
             ' client is aborted instead.
@@ -42,7 +42,7 @@ Public Class DBManager
         Dim Rtn As Boolean = False
 
         Try
-            cl = New GalaxyTrackCoreUIClient(instcntx, App.Configuration.ServiceEndpointName)
+            cl = New GalaxyTrackCoreUIClient(instcntx, App.Configuration.BaseEndpointName)
             Rtn = cl.UpdateStationMaster(StnInfo)
             cl.Close()
         Catch ex As Exception
@@ -57,7 +57,7 @@ Public Class DBManager
         Dim Rtn As Boolean = False
 
         Try
-            cl = New GalaxyTrackCoreUIClient(instcntx, App.Configuration.ServiceEndpointName)
+            cl = New GalaxyTrackCoreUIClient(instcntx, App.Configuration.BaseEndpointName)
             Rtn = cl.InsertStationMaster(StnInfo)
             cl.Close()
         Catch ex As Exception
@@ -72,7 +72,7 @@ Public Class DBManager
         Dim Rtn As Boolean = False
 
         Try
-            cl = New GalaxyTrackCoreUIClient(instcntx, App.Configuration.ServiceEndpointName)
+            cl = New GalaxyTrackCoreUIClient(instcntx, App.Configuration.BaseEndpointName)
             Rtn = cl.DeleteStationMaster(LineNumber)
             cl.Close()
         Catch ex As Exception

@@ -117,7 +117,7 @@ Partial Class frmEditStation
         Me.txtLineNumber.Size = New System.Drawing.Size(35, 20)
         Me.txtLineNumber.TabIndex = 8
         Me.txtLineNumber.Text = "1"
-        Me.txtLineNumber.TextAlign = System.Drawing.HorizontalAlignment.Center
+        Me.txtLineNumber.TextAlign = System.Windows.Forms.HorizontalAlignment.Center
         '
         'frmEditStation
         '

@@ -37,6 +37,16 @@ Public Class frmEditStation
         End Set
     End Property
 
+    ''' <summary>The line number shown in the form.</summary>
+    Public Property LineNumber As String
+        Get
+            Return txtLineNumber.Text
+        End Get
+        Set(value As String)
+            txtLineNumber.Text = value
+        End Set
+    End Property
+
     Protected Overrides Sub OnLoad(e As EventArgs)
         MyBase.OnLoad(e)
 
@@ -114,8 +124,8 @@ Public Class frmEditStation
             For Each Stn As GalaxyTrackCoreServiceLibrary.StationMaster In _StnList
                 Dim checkSuffix As String
 
-                ' Skip this station if neither are available.
-                If Stn.Name Is Nothing OrElse LANTurnstileName Is Nothing Then
+                ' Skip this station if neither are available, and the station being edited.
+                If Stn.Name Is Nothing OrElse LANTurnstileName Is Nothing OrElse IsEditedStation(Stn) Then
                     Continue For
                 End If
 
@@ -144,8 +154,8 @@ Public Class frmEditStation
             For Each Stn As GalaxyTrackCoreServiceLibrary.StationMaster In _StnList
                 Dim checkSuffix As String
 
-                ' Skip this station if neither are available.
-                If Stn.Name Is Nothing OrElse LANTurnstileName Is Nothing Then
+                ' Skip this station if neither are available, and the station being edited.
+                If Stn.Name Is Nothing OrElse LANTurnstileName Is Nothing OrElse IsEditedStation(Stn) Then
                     Continue For
                 End If
 
@@ -174,7 +184,7 @@ Public Class frmEditStation
                     Dim StationIP As String
 
                     ' Skip this station if neither are available.
-                    If Stn.IPAddress Is Nothing OrElse Stn.Name Is Nothing OrElse IPAddress Is Nothing Then
+                    If Stn.IPAddress Is Nothing OrElse Stn.Name Is Nothing OrElse IPAddress Is Nothing OrElse IsEditedStation(Stn) Then
                         Continue For
                     End If
 
@@ -196,6 +206,10 @@ Public Class frmEditStation
         End If
 
         Return True
+    End Function
+
+    Private Function IsEditedStation(Stn As GalaxyTrackCoreServiceLibrary.StationMaster) As Boolean
+        Return _StnConfig IsNot Nothing AndAlso Stn.LineNumber = _StnConfig.LineNumber
     End Function
 
     Private Sub CreateStationConfig()

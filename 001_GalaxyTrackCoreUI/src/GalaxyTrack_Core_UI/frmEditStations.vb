@@ -46,6 +46,10 @@ Public Class frmEditStations
         End Get
     End Property
 
+    Public Shared Function GetInstance() As frmEditStations
+        Return New frmEditStations()
+    End Function
+
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         MyBase.OnLoad(e)
 
@@ -294,13 +298,13 @@ Public Class frmEditStations
             loForm.LineNumber = Nothing
             If loForm.ShowDialog() = DialogResult.OK Then
                 'OK
-                Dim lNewStationMaster As StationMaster = loForm.Station
+                Dim lNewStationMaster As StationMaster = loForm.StnConfig
                 ' The end of the list. With 5 rows the new station gets position 5, the index it
                 ' is inserted at below.
                 Dim lnPosition As Integer = lvwStations.Items.Count
 
                 'Save to database
-                If DBMan.AddNewStation(lNewStationMaster, lnPosition) Then
+                If DBManager.AddStation(lNewStationMaster, lnPosition) Then
 
                     'Add it to the end of the list
                     Dim lvi As ListViewItem = CreateListItem(lNewStationMaster)
@@ -344,10 +348,10 @@ Public Class frmEditStations
         Using loForm As New frmEditStation(loStation, frmMain.StationMasterList)
             If loForm.ShowDialog() = DialogResult.OK Then
                 'Get the return object
-                loStation = loForm.Station
+                loStation = loForm.StnConfig
 
                 'Update DB
-                If DBMan.UpdateStation(loStation) Then
+                If DBManager.UpdateStation(loStation) Then
 
                     'Update the listview
                     lvi.SubItems(0).Text = loStation.LineNumber
@@ -389,7 +393,7 @@ Public Class frmEditStations
                            MessageBoxIcon.Question) = DialogResult.OK Then
 
             'OK so delete it
-            If DBMan.DeleteStation(loStation.LineNumber) Then
+            If DBManager.DeleteStation(loStation.LineNumber) Then
                 'Database op successful, so remove from the list
                 lvwStations.Items(lnIndex).Remove()
                 ' After the removal, lnIndex points at the next row. SelectStation clamps it, so

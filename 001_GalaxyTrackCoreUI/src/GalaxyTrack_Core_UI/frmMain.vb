@@ -14,12 +14,13 @@ Public Class frmMain
     ''' must stay equal.
     ''' </summary>
     Private Const SERVICE As String = "GalaxyTrack Core - Beldatra"
+    Private Const gDB_TT As String = "GalaxyTrack DB"
     Private serviceMonitor1 As ServiceMonitor
 
 #Region " System Tray Members "
     ' The minimize to system tray backing field... there is also an enabled backing field
     ' which is contained in the MinToSysTrayMgr class.
-    Private m_minToSysTray As Boolean = True
+    Private m_minToSysTray As Boolean = False
 
     ' Instance of the MinToSysTrayMgr class
     Private m_minToSysTrayMgr As MinToSysTrayMgr
@@ -30,6 +31,13 @@ Public Class frmMain
     Private client As GalaxyTrackCoreUIClientControl
 
 #Region " Form Overrides "
+
+    Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+        MyBase.OnLoad(e)
+        InitializeConfiguration()
+        m_minToSysTrayMgr = New MinToSysTrayMgr(Me, m_minToSysTray)
+        RestoreWindowState()
+    End Sub
 
     Protected Overrides Sub OnFormClosing(ByVal e As System.Windows.Forms.FormClosingEventArgs)
         MyBase.OnFormClosing(e)
@@ -50,6 +58,15 @@ Public Class frmMain
 #End Region
 
 #Region " Form Properties "
+
+    ''' <summary>
+    ''' A fresh list from the service on every call, or Nothing when it cannot be read.
+    ''' </summary>
+    Public Shared ReadOnly Property StationMasterList As List(Of StationMaster)
+        Get
+            Return DBManager.GetStationList()
+        End Get
+    End Property
 
     Protected Property KeepWindowOnTop As Boolean
         Get
@@ -119,13 +136,13 @@ Public Class frmMain
 
             Dim result As DialogResult = frmEditStns.ShowDialog()
 
-            If (frmEditStns.StationsUpdated) Then
+            If (frmEditStns.StnViewOrderChanged) Then
                 OrderDataGridRows()
             End If
 
             ' After deletions the stations are re-queried and every returned station is replayed
             ' through the update path.
-            If (frmEditStns.StationsDeleted) Then
+            If (frmEditStns.StnConfigChanged) Then
                 ' Requery and update the display
                 client.Requery()
                 Dim stations As List(Of StationInfo) = client.GetAllStationsAsList
@@ -199,15 +216,15 @@ Public Class frmMain
                 Dim result As IAsyncResult = Me.BeginInvoke(New StationChangedDelegate(AddressOf StationChangedHandler), c, info)
             Else
                 Select Case (c)
-                    Case StationEventType.Inserted
+                    Case StationEventType.Added
                         HandleAddStation(info)
-                    Case StationEventType.StationActive
+                    Case StationEventType.Online
                         HandleActivateStation(info)
-                    Case StationEventType.Updater
+                    Case StationEventType.Updated
                         HandleUpdateStation(info)
-                    Case StationEventType.Deleted
+                    Case StationEventType.Removed
                         HandleDeleteStation(info)
-                    Case StationEventType.StationInActive
+                    Case StationEventType.StatusUpdated
                         HandleDeactivateStation(info)
                 End Select
             End If
@@ -231,7 +248,7 @@ Public Class frmMain
                         ToolDatabaseStatus(tsslGalaxyDBStatus, gDB_TT, dbStatus.IsOpen)
 
                     Case DatabaseType.BeldatraOpacity
-                        ToolStatus(tsslBeldatraDBStatus, "Beldatra DB", dbStatus.IsOpen)
+                        ToolDatabaseStatus(tsslBeldatraDBStatus, "Beldatra DB", dbStatus.IsOpen)
                 End Select
             End If
         Catch ex As Exception
@@ -279,7 +296,7 @@ Public Class frmMain
                 dgvStationStatus.Rows.Clear()
                 ToolStatus(tsslHostServiceStatus, "Host Service", False)
                 ToolDatabaseStatus(tsslGalaxyDBStatus, gDB_TT, False)
-                ToolStatus(tsslBeldatraDBStatus, "Beldatra DB", False)
+                ToolDatabaseStatus(tsslBeldatraDBStatus, "Beldatra DB", False)
 
                 Dim tts(0) As ThreadManager
                 tts(0) = client
@@ -335,12 +352,15 @@ Public Class frmMain
         ' The labels start as closed/disconnected and show that until the first status event
         ' arrives.
         ToolDatabaseStatus(tsslGalaxyDBStatus, gDB_TT, False)
-        ToolStatus(tsslBeldatraDBStatus, "Beldatra DB", False)
+        ToolDatabaseStatus(tsslBeldatraDBStatus, "Beldatra DB", False)
         ToolStatus(tsslHostServiceStatus, "Host Service", False)
 
-        serviceMonitor1 = New ServiceMonitor(SERVICE)
-        AddHandler serviceMonitor1.StatusChanged, AddressOf ServiceStatusChanged
-        serviceMonitor1.StartMonitor()
+        ' Reloading the settings (after Options) keeps the running monitor.
+        If serviceMonitor1 Is Nothing Then
+            serviceMonitor1 = New ServiceMonitor(SERVICE)
+            AddHandler serviceMonitor1.StatusChanged, AddressOf ServiceStatusChanged
+            serviceMonitor1.StartMonitor()
+        End If
     End Sub
 
     ''' <summary>
@@ -513,7 +533,7 @@ Public Class frmMain
         ' in list order, and unlisted rows keep their relative order below them. For example, grid
         ' 1,2,3 with order "3,1" gives 3,1,2. Numbers with no row are skipped, and an empty order
         ' changes nothing.
-        Dim order As String = App.Configuration.StationOrder
+        Dim order As String = App.Configuration.StationViewOrder
         Dim separators(0) As Char
         separators(0) = ","c
         Dim lineNumbers As List(Of String) = New List(Of String)(order.Split(separators, StringSplitOptions.RemoveEmptyEntries))
@@ -633,14 +653,14 @@ Public Class frmMain
         ' When the window is maximized or minimized, Bounds describes that state. RestoreBounds is
         ' saved instead, so the normal size and position come back.
         If Me.WindowState = FormWindowState.Normal Then
-            App.Configuration.WindowBounds = Me.Bounds
+            App.Configuration.Bounds = Me.Bounds
         Else
-            App.Configuration.WindowBounds = Me.RestoreBounds
+            App.Configuration.Bounds = Me.RestoreBounds
         End If
 
         App.Configuration.WindowState = Me.WindowState
-        App.Configuration.WinKeepWindowOnTop = Me.KeepWindowOnTop
-        App.Configuration.WindowMinimizeToSysTray = Me.MinimizeToSysTray
+        App.Configuration.KeepWindowOnTop = Me.KeepWindowOnTop
+        App.Configuration.MinimizeToSysTray = Me.MinimizeToSysTray
 
         ' The result of the write is not checked, so a failed save is silent.
         Dim result As Boolean = App.Configuration.Write()
@@ -649,22 +669,22 @@ Public Class frmMain
 
     Protected Sub RestoreWindowState()
 
-        Dim bounds As Rectangle = App.Configuration.WindowBounds
+        Dim bounds As Rectangle = App.Configuration.Bounds
 
         ' On first run the saved bounds are empty, and the designer's centre-screen placement is
         ' kept.
         If Not bounds.IsEmpty Then
-            Me.Bounds = App.Configuration.WindowBounds
+            Me.Bounds = App.Configuration.Bounds
         End If
 
         ' Bounds are applied before WindowState, so a window restored as maximized still
         ' un-maximizes to the saved size.
         Me.WindowState = App.Configuration.WindowState
 
-        Me.KeepWindowOnTop = App.Configuration.WinKeepWindowOnTop
+        Me.KeepWindowOnTop = App.Configuration.KeepWindowOnTop
 
         ' Set now that everything is good to go.
-        Me.MinimizeToSysTray = App.Configuration.WindowMinimizeToSysTray
+        Me.MinimizeToSysTray = App.Configuration.MinimizeToSysTray
 
     End Sub
 

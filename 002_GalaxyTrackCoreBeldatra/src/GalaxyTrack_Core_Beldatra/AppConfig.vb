@@ -39,7 +39,7 @@ Public Class AppConfig
 
 
   Public Sub New()
-
+    SetDefaults()
   End Sub
 
   ''' <summary>

@@ -90,7 +90,7 @@ Namespace GalaxyTrack_Core_Beldatra
                     If Not StationInvalidateAuthToken(conn, Stn) Then
                         NA_Logger.Log(LogLevel.Critical, "StationLogOff: Failed to invalidate AuthToken for station {0}", Stn.ToString())
                     End If
-                    RaiseEvent ClientConnectionChanged(Stn, True)
+                    RaiseEvent ClientConnectionChanged(Stn, False)
                 End If 'If TryOpenConnection(conn)
             End Using 'Using ....
         End Sub

@@ -28,8 +28,8 @@ Namespace GalaxyTrack_Core_Beldatra
 			' Document this heavily to try and track what is happening and when it is supposed to happen
 			' e,g a Driver Selects a Station where the Station Changed Event is raised. All Clients will need to know this and update their internal settings.
 
-			AddHandler GalaxyTrackCoreService.GalaxyTrackStationChanged, AddressOf GalaxyTrackStationChanged
-			AddHandler GalaxyTrackCoreService.DatabaseStateChanged, AddressOf GalaxyTrackCoreDatabaseStateChanged
+			AddHandler SystemManager.StationChanged, AddressOf GalaxyTrackStationChanged
+			AddHandler SystemManager.DatabaseConnectionStateChanged, AddressOf GalaxyTrackCoreDatabaseStateChanged
 		End Sub
 
 #Region "Subscription and Normal Service Calls"
@@ -186,15 +186,15 @@ Namespace GalaxyTrack_Core_Beldatra
 
 		Public Sub UpdateStationList() Implements IGalaxyTrackCoreUIService.UpdateStationList
 
-			Dim Result As Boolean = GalaxyTrackCoreService.UpdateStationList()
+			Dim Result As Boolean = SystemManager.UpdateStationList()
 
 		End Sub
 
 		Public Function GetAllStations() As System.Collections.Generic.List(Of StationInfo) Implements IGalaxyTrackCoreUIService.GetAllStations
-			Return GalaxyTrackCoreService.GetAllStations()
+			Return SystemManager.GetAllStations()
 		End Function
 		Public Function GetDatabaseStatus() As System.Collections.Generic.List(Of DatabaseStatus) Implements IGalaxyTrackCoreUIService.GetDatabaseStatus
-			Return GalaxyTrackCoreService.GetDatabaseStatus()
+			Return SystemManager.GetDatabaseStatus()
 		End Function
 
 		Function GetVersion() As String Implements IGalaxyTrackCoreUIService.GetVersion
@@ -219,19 +219,19 @@ Namespace GalaxyTrack_Core_Beldatra
 
 		Function UpdateStation(StnMaster As StationMaster) As Boolean Implements IGalaxyTrackCoreUIService.UpdateStation
 
-			Return GalaxyTrackCoreService.InsertStation(StnMaster)
+			Return GalaxyTrackCoreService.UpdateStationIdentity(StnMaster)
 
 		End Function
 
 		Function InsertStation(StnMaster As StationMaster) As Boolean Implements IGalaxyTrackCoreUIService.InsertStation
 
-			Return GalaxyTrackCoreService.UpdateStationIdentity(StnMaster)
+			Return GalaxyTrackCoreService.InsertStation(StnMaster)
 
 		End Function
 
 		Function DeleteStation(LineNumber As String) As Boolean Implements IGalaxyTrackCoreUIService.DeleteStation
 
-			Return GalaxyTrackCoreService.StationExists(LineNumber)
+			Return GalaxyTrackCoreService.DeleteStation(LineNumber)
 
 		End Function
 #End Region

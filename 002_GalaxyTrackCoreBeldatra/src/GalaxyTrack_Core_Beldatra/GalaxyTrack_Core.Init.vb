@@ -218,6 +218,23 @@ Namespace GalaxyTrack_Core_Beldatra
             Return False
         End Function
 
+        Friend Shared Function DeleteStation(ByVal LineNumber As String) As Boolean
+            Using conn As SqlCeConnection = New SqlCeConnection(DatabaseHelper.GetSqlCeConnectionString())
+                Dim ErrMsg As String = ""
+                If TryOpenConnection(conn, ErrMsg) Then
+                    Try
+                        Using cmd As New SqlCeCommand("DELETE FROM StationMaster WHERE LineNumber = @LineNumber", conn)
+                            cmd.Parameters.AddWithValue("@LineNumber", LineNumber)
+                            Return cmd.ExecuteNonQuery() = 1
+                        End Using
+                    Catch ex As Exception
+                        NA_Logger.Log(LogLevel.Error, "StationMaster delete error: {0}", ex.Message)
+                    End Try
+                End If
+            End Using
+            Return False
+        End Function
+
 #End Region
 
 #Region "Database Creation Routines"

@@ -60,6 +60,43 @@ Public Class StationManager
         End Get
     End Property
 
+    ''' <summary>
+    ''' Starts the manager thread, whose InitManager loads the stations from the database.
+    ''' </summary>
+    Public Sub DBInit()
+        Start()
+    End Sub
+
+    ''' <summary>
+    ''' The stations as the database holds them, for callers that have no running manager.
+    ''' </summary>
+    Public Shared Function GetAllStationsFromDb() As List(Of StationInfo)
+        Dim lStnMasterList As List(Of StationMaster) = Nothing
+        GalaxyTrackCoreService.LoadAllStations(lStnMasterList)
+        Return lStnMasterList.ConvertAll(Function(lStnMaster) New StationInfo(lStnMaster))
+    End Function
+
+    ''' <summary>
+    ''' Stops the manager thread that serves the stations; its ShutdownManager closes them.
+    ''' </summary>
+    Public Sub ShutdownRfid()
+        StopThreads(2000, {Me})
+    End Sub
+
+    ''' <summary>
+    ''' Removes every station from the list, raising Removed for each when Notify is set.
+    ''' </summary>
+    Public Function UnloadStationInfo(ByVal Notify As Boolean) As Boolean
+        If Notify Then
+            RemoveAllStations()
+        Else
+            SyncLock mStnInfoList
+                mStnInfoList.Clear()
+            End SyncLock
+        End If
+        Return True
+    End Function
+
     Protected Overrides Sub ThreadMain()
         Dim lExitFlag As Boolean = False
         Dim lWaitEventList(2) As WaitHandle
@@ -122,13 +159,13 @@ Public Class StationManager
         ' has loaded.
         If lSuccessFlag = True Then
             ' Add an event handles to be notified whenever a station's status changes
-            AddHandler GalaxyTrackCoreService.ClientStatusUpdated, AddressOf OnClientStatusUpdated
+            AddHandler GalaxyTrackCoreService.ClientStatusUpdate, AddressOf OnClientStatusUpdated
 
             ' This event is fired whenever a new transaction is received by a client driver.
             AddHandler GalaxyTrackCoreService.ClientTransactionReceived, AddressOf OnStationTransactionReceived
 
             ' This event is fired whenever a station goes on/off line.
-            AddHandler GalaxyTrackCoreService.ClientConnectionChange, AddressOf OnStationConnectionChange
+            AddHandler GalaxyTrackCoreService.ClientConnectionChanged, AddressOf OnStationConnectionChange
 
             ' Create and start a timer to check for idle/disconnected clients
             mCheckForIdleStationsTimer = New Timers.Timer(90000)
@@ -145,13 +182,13 @@ Public Class StationManager
         mShutdownInProgress = True
 
         ' Remove an event handles to be notified whenever a station's status changes
-        RemoveHandler GalaxyTrackCoreService.ClientStatusUpdated, AddressOf OnClientStatusUpdated
+        RemoveHandler GalaxyTrackCoreService.ClientStatusUpdate, AddressOf OnClientStatusUpdated
 
         ' Remove event handles to be notified of new or changed transactions
         RemoveHandler GalaxyTrackCoreService.ClientTransactionReceived, AddressOf OnStationTransactionReceived
 
         ' Remove the connection change event handler
-        RemoveHandler GalaxyTrackCoreService.ClientConnectionChange, AddressOf OnStationConnectionChange
+        RemoveHandler GalaxyTrackCoreService.ClientConnectionChanged, AddressOf OnStationConnectionChange
 
         ' Close all servers
         CloseAllStations()
@@ -281,6 +318,13 @@ Public Class StationManager
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' True when the database record names the station differently from the tracked one.
+    ''' </summary>
+    Protected Function StnMasterDBCompare(ByVal DbStnMaster As StationMaster, ByVal StnMaster As StationMaster) As Boolean
+        Return DbStnMaster.Name <> StnMaster.Name
+    End Function
 
     ' Close all stations
     Protected Sub CloseAllStations()

@@ -70,7 +70,7 @@ Namespace GalaxyTrack_Core_Beldatra
     Protected Sub InitManager()
       Logger.WriteLog(LogLevel.Debug, "Initializing System Manager...")
       ' Set initial conditions.
-      AddHandler GalaxyTrackCoreService.DatabaseConnectionStateChanged, AddressOf OnDatabaseConnectionStateChanged
+      AddHandler GalaxyTrackCoreService.DBConnectionStateChange, AddressOf OnDatabaseConnectionStateChanged
 
       ' The database handler is attached before these checks, so a status change raised while they
       ' run is recorded.
@@ -81,7 +81,7 @@ Namespace GalaxyTrack_Core_Beldatra
       ' reach listeners.
       AddHandler mStnMgr.StationChanged, AddressOf mStnMgr_StationChanged
       mStnMgr.DBInit()
-      mStnMgr.UpdateFromDB()
+      mStnMgr.UpdateStationList()
 
     End Sub
 
@@ -102,6 +102,11 @@ Namespace GalaxyTrack_Core_Beldatra
       RaiseEvent DatabaseConnectionStateChanged(DatabaseStatus)
     End Sub
 
+    Private Shared Sub SetProperty(Status As DatabaseStatus, IsOpen As Boolean, ErrMsg As String)
+      Status.IsOpen = IsOpen
+      Status.ErrMsg = ErrMsg
+    End Sub
+
 #Region "Station Methods"
 
     ''' <summary>
@@ -110,7 +115,7 @@ Namespace GalaxyTrack_Core_Beldatra
     ''' </summary>
     Public Shared Function GetAllStations() As List(Of StationInfo)
       If mStnMgr IsNot Nothing Then
-        Return mStnMgr.GetStationsFromDb
+        Return mStnMgr.GetStationList
       Else
         Return StationManager.GetAllStationsFromDb
       End If
@@ -121,7 +126,7 @@ Namespace GalaxyTrack_Core_Beldatra
     ''' </summary>
     Public Shared Function UpdateStationList() As Boolean
       If mStnMgr IsNot Nothing Then
-        mStnMgr.UpdateFromDB()
+        mStnMgr.UpdateStationList()
         Return True
       Else
         Return False
