@@ -82,12 +82,13 @@ Public Class AppConfig
 
     Public Property BaseEndpointName As String
 
-    ''' <summary>The UI service's address on the host named by the defaults above.</summary>
-    Public ReadOnly Property ServiceAddress As String
-        Get
-            Return String.Format("net.tcp://{0}:{1}/GalaxyTrackCoreUIService{2}", DefaultServerAddress, DefaultServerPort, DefaultServerName)
-        End Get
-    End Property
+    ''' <summary>
+    ''' The UI service's address on the host named by the defaults above; a function, not a
+    ''' property, so that it is not stored in the settings file.
+    ''' </summary>
+    Public Function ServiceAddress() As String
+        Return String.Format("net.tcp://{0}:{1}/GalaxyTrackCoreUIService{2}", DefaultServerAddress, DefaultServerPort, DefaultServerName)
+    End Function
 
 #End Region
 
