@@ -9,4 +9,14 @@ Friend Module TestData
     IO.File.Delete(Holders.DatabaseHelper.GetSqlCeDatabasePath())
     Assert.True(CoreService.EnsureDatabase())
   End Sub
+
+  ''' <summary>Waits up to TimeoutMS for Condition, letting forms handle their messages meanwhile.</summary>
+  Friend Sub WaitFor(Condition As Func(Of Boolean), Optional TimeoutMS As Integer = 20000)
+    Dim watch As Stopwatch = Stopwatch.StartNew()
+    Do Until Condition()
+      If watch.ElapsedMilliseconds > TimeoutMS Then Throw New TimeoutException("Condition not met in time")
+      Application.DoEvents()
+      Threading.Thread.Sleep(50)
+    Loop
+  End Sub
 End Module

@@ -26,7 +26,7 @@ Namespace System.Data.SqlServerCe
     End Property
 
     Friend Function ToSqlite() As String
-      Return New SqliteConnectionStringBuilder() With {.DataSource = DataSource, .FailIfMissing = True}.ConnectionString
+      Return New SqliteConnectionStringBuilder() With {.DataSource = DataSource, .FailIfMissing = True, .Enlist = False}.ConnectionString
     End Function
   End Class
 

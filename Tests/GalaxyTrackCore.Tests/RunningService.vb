@@ -1,0 +1,66 @@
+Imports System.Reflection
+Imports System.ServiceModel
+Imports GalaxyTrackCoreServiceLibrary
+Imports Beldatra = GalaxyTrack_Core_Beldatra
+Imports CoreService = GalaxyTrack_Core_Beldatra.GalaxyTrackCoreService
+
+''' <summary>
+''' The service started in this process through its own OnStart, with stations 1 and 2 in its
+''' database, and the mono-service lock file naming this process so the UI's ServiceMonitor sees
+''' it running. Shared by every test of the "Running service" collection.
+''' </summary>
+Public Class RunningService
+  Implements IDisposable
+
+  Friend Const LockFile As String = "/tmp/GalaxyTrackCore-Beldatra.lock"
+  Friend Const StationServiceAddress As String = "http://127.0.0.1:14221/GalaxyTrackCoreService"
+  Private ReadOnly mService As New TestableService()
+
+  Public Sub New()
+    ' Nothing listens on port 1: the shop-floor database fails at once instead of waiting on DNS.
+    Beldatra.App.Configuration.SQLBeldatraDataSource = "127.0.0.1,1"
+    TestData.ResetStationDatabase()
+    CoreService.InsertStation(New StationMaster With {.LineNumber = "1", .Name = "LINE1", .IPAddress = "10.0.0.1"})
+    CoreService.InsertStation(New StationMaster With {.LineNumber = "2", .Name = "LINE2", .IPAddress = "10.0.0.2"})
+    mService.StartService()
+    IO.File.WriteAllText(LockFile, Process.GetCurrentProcess().Id.ToString())
+    TestData.WaitFor(Function() StationManager IsNot Nothing AndAlso StationManager.IsInitialized, 60000)
+  End Sub
+
+  ''' <summary>The running StationManager that SystemManager created.</summary>
+  Friend Shared ReadOnly Property StationManager As Beldatra.StationManager
+    Get
+      Return CType(GetType(Beldatra.SystemManager).GetField("mStnMgr", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Beldatra.StationManager)
+    End Get
+  End Property
+
+  Friend Shared Function StationClient() As IGalaxyTrackCoreService
+    Return New ChannelFactory(Of IGalaxyTrackCoreService)(New BasicHttpBinding(), StationServiceAddress).CreateChannel()
+  End Function
+
+  Public Sub Dispose() Implements IDisposable.Dispose
+    IO.File.Delete(LockFile)
+    ' Mono's WCF leaves a completed TransactionScope on the thread that closes a host, which SQLite
+    ' then trips over: stop on a thread of its own.
+    Dim stopper As New Threading.Thread(AddressOf mService.StopService)
+    stopper.Start()
+    stopper.Join()
+  End Sub
+
+  Private Class TestableService
+    Inherits Beldatra.GalaxyTrackCoreBeldatraService
+
+    Public Sub StartService()
+      OnStart(Nothing)
+    End Sub
+
+    Public Sub StopService()
+      OnStop()
+    End Sub
+  End Class
+End Class
+
+<CollectionDefinition("Running service")>
+Public Class RunningServiceCollection
+  Implements ICollectionFixture(Of RunningService)
+End Class
