@@ -6,25 +6,34 @@ Imports CoreService = GalaxyTrack_Core_Beldatra.GalaxyTrackCoreService
 
 ''' <summary>
 ''' The service started in this process through its own OnStart, with stations 1 and 2 in its
-''' database, and the mono-service lock file naming this process so the UI's ServiceMonitor sees
-''' it running. Shared by every test of the "Running service" collection.
+''' database and the shop-floor stand-in running, and the mono-service lock file naming this
+''' process so the UI's ServiceMonitor sees it running. Shared by every test of the "Running service" collection.
 ''' </summary>
 Public Class RunningService
   Implements IDisposable
 
   Friend Const LockFile As String = "/tmp/GalaxyTrackCore-Beldatra.lock"
   Friend Const StationServiceAddress As String = "http://127.0.0.1:14221/GalaxyTrackCoreService"
+  Friend Shared ReadOnly ShopFloorDatabaseFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "gt-shopfloor-" & Guid.NewGuid().ToString("N") & ".db")
   Private ReadOnly mService As New TestableService()
+  Private ReadOnly mShopFloor As Process
 
   Public Sub New()
-    ' Nothing listens on port 1: the shop-floor database fails at once instead of waiting on DNS.
-    Beldatra.App.Configuration.SQLBeldatraDataSource = "127.0.0.1,1"
+    ' The shop-floor SQL Server stand-in on a free port, named in the service's settings.
+    Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+    probe.Start()
+    Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+    probe.Stop()
+    mShopFloor = Process.Start(New ProcessStartInfo("mono", String.Format("ShopFloorSqlServer.exe {0} {1}", port, ShopFloorDatabaseFile)) With {
+      .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
+    mShopFloor.StandardOutput.ReadLine()
+    Beldatra.App.Configuration.SQLBeldatraDataSource = "127.0.0.1," & port
     TestData.ResetStationDatabase()
     CoreService.InsertStation(New StationMaster With {.LineNumber = "1", .Name = "LINE1", .IPAddress = "10.0.0.1"})
     CoreService.InsertStation(New StationMaster With {.LineNumber = "2", .Name = "LINE2", .IPAddress = "10.0.0.2"})
     mService.StartService()
     IO.File.WriteAllText(LockFile, Process.GetCurrentProcess().Id.ToString())
-    TestData.WaitFor(Function() StationManager IsNot Nothing AndAlso StationManager.IsInitialized, 60000)
+    TestData.WaitFor(Function() StationManager IsNot Nothing AndAlso StationManager.IsInitialized)
   End Sub
 
   ''' <summary>The running StationManager that SystemManager created.</summary>
@@ -40,6 +49,7 @@ Public Class RunningService
 
   Public Sub Dispose() Implements IDisposable.Dispose
     IO.File.Delete(LockFile)
+    mShopFloor.Kill()
     ' Mono's WCF leaves a completed TransactionScope on the thread that closes a host, which SQLite
     ' then trips over: stop on a thread of its own.
     Dim stopper As New Threading.Thread(AddressOf mService.StopService)
