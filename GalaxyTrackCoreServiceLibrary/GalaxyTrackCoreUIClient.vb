@@ -136,6 +136,13 @@ Public Class GalaxyTrackCoreUIClientControl
         If wasConnected Then RaiseEvent ConnectionStatusChanged(Me, False)
       End Try
     Loop Until mExitThreadEvent.WaitOne(CheckIntervalMS)
+    ' Unsubscribed, the service sends no more callbacks to a channel that is going away.
+    If mConnected Then
+      Try
+        mChannel.Unsubscribe()
+      Catch ex As Exception When TypeOf ex Is CommunicationException OrElse TypeOf ex Is TimeoutException
+      End Try
+    End If
     Disconnect()
   End Sub
 

@@ -2,7 +2,6 @@ Imports System.Reflection
 Imports System.ServiceModel
 Imports GalaxyTrackCoreServiceLibrary
 Imports Beldatra = GalaxyTrack_Core_Beldatra
-Imports CoreService = GalaxyTrack_Core_Beldatra.GalaxyTrackCoreService
 
 ''' <summary>
 ''' The service started in this process through its own OnStart, with stations 1 and 2 in its
@@ -28,10 +27,20 @@ Public Class RunningService
       .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
     mShopFloor.StandardOutput.ReadLine()
     Beldatra.App.Configuration.SQLBeldatraDataSource = "127.0.0.1," & port
+    ' The stations are written past the service's own routines, which would record the database as
+    ' open before the service starts watching it.
     TestData.ResetStationDatabase()
-    CoreService.InsertStation(New StationMaster With {.LineNumber = "1", .Name = "LINE1", .IPAddress = "10.0.0.1"})
-    CoreService.InsertStation(New StationMaster With {.LineNumber = "2", .Name = "LINE2", .IPAddress = "10.0.0.2"})
-    mService.StartService()
+    Using conn As New SqlServerCe.SqlCeConnection(Holders.DatabaseHelper.GetSqlCeConnectionString())
+      conn.Open()
+      Using cmd As New SqlServerCe.SqlCeCommand("INSERT INTO StationMaster (LineNumber, Name, IPAddress) VALUES ('1', 'LINE1', '10.0.0.1'), ('2', 'LINE2', '10.0.0.2')", conn)
+        cmd.ExecuteNonQuery()
+      End Using
+    End Using
+    ' Started on a thread of its own, as the service control manager starts it: hosts opened on
+    ' a test's thread would run every call through that thread's synchronization context.
+    Dim starter As New Threading.Thread(AddressOf mService.StartService)
+    starter.Start()
+    starter.Join()
     IO.File.WriteAllText(LockFile, Process.GetCurrentProcess().Id.ToString())
     TestData.WaitFor(Function() StationManager IsNot Nothing AndAlso StationManager.IsInitialized)
   End Sub

@@ -66,6 +66,14 @@ Friend NotInheritable Class AppStarter
         Return MyBase.OnStartup(eventArgs)
     End Function
 
+    ''' <summary>
+    ''' A second launch brings the running window forward.
+    ''' </summary>
+    Protected Overrides Sub OnStartupNextInstance(ByVal eventArgs As ApplicationServices.StartupNextInstanceEventArgs)
+        MyBase.OnStartupNextInstance(eventArgs)
+        BringToFront()
+    End Sub
+
     Protected Overrides Function OnUnhandledException(ByVal e As ApplicationServices.UnhandledExceptionEventArgs) As Boolean
         MessageBox.Show("An unexpected error occurred: " & e.Exception.Message, "Application error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Return MyBase.OnUnhandledException(e)

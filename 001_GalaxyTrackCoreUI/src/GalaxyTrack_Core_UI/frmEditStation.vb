@@ -105,6 +105,7 @@ Public Class frmEditStation
         ' A single digit is required, which matches the one-character limit on the text box.
         FormValidator.AddRegexValidation(txtLineNumber, stationConfig.LineNumber, "^\d$", "Valid number required", True)
         FormValidator.AddRegexValidation(txtName, stationConfig.Name, regNamePattern, "Valid station name required (max 20 characters)", True)
+        txtIPAddress.Text = stationConfig.IPAddress
         FormValidator.AddIPAddressValidation(txtIPAddress, True)
     End Sub
 
