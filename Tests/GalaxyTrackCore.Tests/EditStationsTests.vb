@@ -120,9 +120,9 @@ Public Class EditStationsTests
 
   <Fact>
   Public Sub TheStationFormRefusesBadFieldsAndStationsInUse()
-    Dim stations As List(Of StationMaster) = DBManager.GetStationList()
+    Dim line1 As New StationMaster With {.LineNumber = "1", .Name = "LINE1", .IPAddress = "10.0.0.1"}
+    Dim stations As New List(Of StationMaster) From {line1, New StationMaster With {.LineNumber = "2", .Name = "LINE2", .IPAddress = "10.0.0.2"}}
     Dim shown As New List(Of String)
-    Dim line1 As StationMaster = stations.Single(Function(stn) stn.LineNumber = "1")
 
     Assert.False(Accepts(Nothing, stations, shown, "", "LINE4", "10.0.0.4"))
     Assert.False(Accepts(Nothing, stations, shown, "A", "LINE4", "10.0.0.4"))
