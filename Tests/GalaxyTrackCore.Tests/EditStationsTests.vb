@@ -82,7 +82,7 @@ Public Class EditStationsTests
     mForm.mnuToolsEditStations.PerformClick()
     Assert.Empty(mFailures)
     Assert.Empty(OpeningWindows.Failures)
-    Assert.Equal({"Press OK to delete LINE3."}, shown)
+    Assert.Equal({"Press OK to delete LINE3B."}, shown)
     Assert.Equal("3,1,2", App.Configuration.StationViewOrder)
     TestData.WaitFor(Function() mForm.dgvStationStatus.Rows.Count = 3, 70000)
     Assert.Equal({"3", "1", "2"}, mForm.dgvStationStatus.Rows.Cast(Of DataGridViewRow)().Select(Function(row) CStr(row.Cells(0).Value)))

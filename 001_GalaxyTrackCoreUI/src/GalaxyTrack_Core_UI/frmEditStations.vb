@@ -357,6 +357,7 @@ Public Class frmEditStations
                     lvi.SubItems(0).Text = loStation.LineNumber
                     lvi.SubItems(1).Text = loStation.Name
                     lvi.SubItems(2).Text = loStation.IPAddress
+                    lvi.Tag = loStation
 
                     'Set the config flag
                     mb_StnConfigChanged = True
