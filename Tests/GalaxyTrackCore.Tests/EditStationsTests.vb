@@ -131,13 +131,16 @@ Public Class EditStationsTests
     Assert.Empty(shown)
     Assert.False(Accepts(Nothing, stations, shown, "4", "line2", "10.0.0.4", True))
     Assert.False(Accepts(Nothing, stations, shown, "4", "LINE4", line1.IPAddress, True))
-    Assert.Equal(2, shown.Count)
+    Assert.Equal({"Station 'LINE2' is already in line '2'", "IP Address: '10.0.0.1' is already in-use by station 'LINE1'"}, shown)
     Assert.True(Accepts(line1, stations, shown, "1", line1.Name, line1.IPAddress))
     Assert.True(Accepts(Nothing, stations, shown, "4", "LINE4", "10.0.0.4"))
   End Sub
 
   <Fact>
   Public Sub OptionsSavesOnOkAndChangesNothingOnCancel()
+    Dim labels As Func(Of String) = Function() String.Join(";", mForm.tsslHostServiceStatus.Text, mForm.tsslGalaxyDBStatus.Text, mForm.tsslBeldatraDBStatus.Text)
+    Const running As String = "Host Service is connected;GalaxyTrack DB is open;Beldatra DB is open"
+    TestData.WaitFor(Function() labels() = running)
     OpeningWindows.WhenOpened(Function(form) TypeOf form Is frmOptions,
                               Sub(form)
                                 App.Configuration.StationViewOrder = "1,2"
@@ -145,6 +148,7 @@ Public Class EditStationsTests
                               End Sub)
     mForm.mnuToolsOptions.PerformClick()
     Assert.Equal("1,2", App.Configuration.StationViewOrder)
+    Assert.Equal(running, labels())
     Assert.Contains("<add key=""StationViewOrder"" value=""1,2"" />", IO.File.ReadAllText(IO.Path.Combine(EmbeddedAssemblies.AppDataPaths.GetAppDataFolder(), "GalaxyTrackCoreUI.xml")))
 
     OpeningWindows.WhenOpened(Function(form) TypeOf form Is frmOptions,

@@ -167,7 +167,7 @@ Public Class frmEditStation
                 If checkSuffix = LANTurnstileName Then
                     ' The station is in the same line and lane number as an existing entry.
                     MessageBox.Show(String.Format("Station '{0}' is already in line '{1}'",
-                                                  checkSuffix, lanSuffix),
+                                                  checkSuffix, Stn.LineNumber),
                             "Station Entry Error",
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Error)

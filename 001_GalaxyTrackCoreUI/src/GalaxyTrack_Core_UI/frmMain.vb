@@ -349,14 +349,14 @@ Public Class frmMain
         Logger.Level = App.GetLogLevel(LogLevel.OnState)
         Logger.WriteLine(LogLevel.OnState, "Version: {0} ({1}) {2}", Assembly.GetEntryAssembly().GetName().Version, Assembly.GetEntryAssembly().GetName().Name, IIf(EmbeddedAssemblies.AppStarter.IsStartupAllowed(), "Startup allowed", "Startup restricted"))
 
-        ' The labels start as closed/disconnected and show that until the first status event
-        ' arrives.
-        ToolDatabaseStatus(tsslGalaxyDBStatus, gDB_TT, False)
-        ToolDatabaseStatus(tsslBeldatraDBStatus, "Beldatra DB", False)
-        ToolStatus(tsslHostServiceStatus, "Host Service", False)
-
-        ' Reloading the settings (after Options) keeps the running monitor.
+        ' Reloading the settings (after Options) keeps the running monitor and the labels it set.
         If serviceMonitor1 Is Nothing Then
+            ' The labels start as closed/disconnected and show that until the first status event
+            ' arrives.
+            ToolDatabaseStatus(tsslGalaxyDBStatus, gDB_TT, False)
+            ToolDatabaseStatus(tsslBeldatraDBStatus, "Beldatra DB", False)
+            ToolStatus(tsslHostServiceStatus, "Host Service", False)
+
             serviceMonitor1 = New ServiceMonitor(SERVICE)
             AddHandler serviceMonitor1.StatusChanged, AddressOf ServiceStatusChanged
             serviceMonitor1.StartMonitor()
