@@ -47,10 +47,16 @@ Public Class ServiceProcessTests
   Public Sub StartsOnAnEmptyDataFolderServesBothEndpointsAndStops()
     StartService()
     Try
-      Dim ui As New GalaxyTrackCoreUIClient(New InstanceContext(New GalaxyTrackCoreService()), "NetTcpBinding_IGalaxyTrackCoreUIService")
-      Assert.Empty(ui.GetStationList())
-      ui.Close()
       Assert.Equal("Station not found", RunningService.StationClient().StationLogOn("1").ErrMsg)
+      Dim ui As IGalaxyTrackCoreUIService = DuplexChannelFactory(Of IGalaxyTrackCoreUIService).CreateChannel(New InstanceContext(New GalaxyTrackCoreService()), New NetTcpBinding(SecurityMode.None), New EndpointAddress("net.tcp://127.0.0.1:14220/GalaxyTrackCoreUIService"))
+      Assert.Empty(ui.GetStationList())
+      ' Once the station manager runs (the shop-floor database is first given its 30 s), the first
+      ' station is tracked as soon as the list is refreshed.
+      TestData.WaitFor(Function() LogText.Contains("Initializing {0}"), 45000)
+      Assert.True(ui.InsertStation(New StationMaster With {.LineNumber = "1", .Name = "LINE1", .IPAddress = "10.0.0.1"}))
+      ui.UpdateStationList()
+      TestData.WaitFor(Function() ui.GetAllStations().Count = 1)
+      CType(ui, ICommunicationObject).Abort()
       Dim settings As String = File.ReadAllText(Path.Combine(DataFolder, "GalaxyTrackCore.json"))
       Assert.Contains("key=""SQLBeldatraPassword""", settings)
       Assert.DoesNotContain("<db-password>", settings.Replace("&lt;", "<").Replace("&gt;", ">"))
@@ -59,5 +65,7 @@ Public Class ServiceProcessTests
       StopService()
     End Try
     Assert.Contains("GalaxyTrack Core - Beldatra stopped", LogText)
+    ' The station manager saw the stop and closed its stations itself.
+    Assert.Contains("Closing LINE1", LogText)
   End Sub
 End Class

@@ -31,6 +31,8 @@ Namespace System.Data.SqlServerCe
   End Class
 
   Public Class SqlCeEngine
+    Implements IDisposable
+
     Private ReadOnly mConnectionString As String
 
     Public Sub New(ConnectionString As String)
@@ -42,6 +44,10 @@ Namespace System.Data.SqlServerCe
       Dim file As String = New SqlCeConnectionStringBuilder(mConnectionString).DataSource
       If IO.File.Exists(file) Then Throw New IOException("The database file already exists: " & file)
       SqliteConnection.CreateFile(file)
+    End Sub
+
+    ''' <summary>Nothing stays open between calls here, so there is nothing to release.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
     End Sub
   End Class
 

@@ -255,7 +255,9 @@ Namespace GalaxyTrack_Core_Beldatra
                 If Not Directory.Exists(Folder) Then
                     Directory.CreateDirectory(Folder)
                 End If
-                Call New SqlCeEngine(ConnString).CreateDatabase()
+                Using Engine As New SqlCeEngine(ConnString)
+                    Engine.CreateDatabase()
+                End Using
                 Try
                     Using conn As SqlCeConnection = New SqlCeConnection(ConnString)
                         conn.Open()

@@ -44,7 +44,9 @@ Public Class StationManager
     Public Function GetStationList() As List(Of StationInfo)
         Dim StationsArray As New List(Of StationInfo)
 
-        StationsArray.AddRange(mStnInfoList)
+        SyncLock mStnInfoList
+            StationsArray.AddRange(mStnInfoList)
+        End SyncLock
 
         Return StationsArray
     End Function
@@ -104,15 +106,18 @@ Public Class StationManager
         ' Initialize the stations
         Do While mInitialized = False And lExitFlag = False
             ' InitManager fails if the database can't be queried, if there are no stations, or if
-            ' an exception is thrown. It is retried every 300000 ms (5 min) until the exit event
-            ' is set.
+            ' an exception is thrown. It is retried every 300000 ms (5 min), or at once when a
+            ' station list refresh is requested, until the exit event is set.
             mInitialized = InitManager()
             If mInitialized = False Then
-                ' Wait for the ThreadMain to exit or 5 minutes before trying again
-                If mExitThreadEvent.WaitOne(300000, True) = True Then
-                    ' The ThreadMain exited
-                    lExitFlag = True
-                End If
+                ' Wait for the ThreadMain to exit, a refresh or 5 minutes before trying again
+                Select Case WaitHandle.WaitAny({mExitThreadEvent, mUpdateStationList}, 300000, True)
+                    Case 0
+                        ' The ThreadMain exited
+                        lExitFlag = True
+                    Case 1
+                        mUpdateStationList.Reset()
+                End Select
             End If
         Loop
 
@@ -122,13 +127,12 @@ Public Class StationManager
         lWaitEventList(2) = mExitThreadEvent
         Do While lExitFlag = False
             ' Events are tested in a fixed order: list refresh first, then the idle check, then
-            ' exit. Exit is seen only after both waits time out, so shutdown can take up to about
-            ' 61 s to be noticed.
+            ' exit. When none is set, WaitAny blocks until one is, so each is seen within about 1 s.
             If mUpdateStationList.WaitOne(1000, True) = True Then
                 ' Update the station list
                 mUpdateStationList.Reset()
                 ResetAllStations()
-            ElseIf mCheckForIdleStationsEvent.WaitOne(60000, True) = True Then
+            ElseIf mCheckForIdleStationsEvent.WaitOne(0, True) = True Then
                 ' Check for stations with no traffic in idleTimeoutms 
                 Dim lResetFlag As Boolean = mCheckForIdleStationsEvent.Reset()
                 CheckForIdleStations()
@@ -189,6 +193,11 @@ Public Class StationManager
 
         ' Remove the connection change event handler
         RemoveHandler GalaxyTrackCoreService.ClientConnectionChanged, AddressOf OnStationConnectionChange
+
+        ' Stop the idle check timer; InitManager makes a new one
+        If mCheckForIdleStationsTimer IsNot Nothing Then
+            mCheckForIdleStationsTimer.Dispose()
+        End If
 
         ' Close all servers
         CloseAllStations()
@@ -269,9 +278,6 @@ Public Class StationManager
                                 RaiseEvent StationChanged(StationEventType.Updated, lStn)
                             End If
 
-                            ' Raised for every matched station, so a renamed station gets two
-                            ' Updated events in one refresh.
-                            RaiseEvent StationChanged(StationEventType.Updated, lStn)
                             lStnMstrFound = True
                             Exit For
 

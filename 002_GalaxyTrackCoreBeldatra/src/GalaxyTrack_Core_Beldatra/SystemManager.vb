@@ -152,6 +152,7 @@ Namespace GalaxyTrack_Core_Beldatra
     ''' </summary>
     Protected Sub ShutdownManager()
       Logger.WriteLog(LogLevel.Debug, "Shutting down System Manager...")
+      RemoveHandler GalaxyTrackCoreService.DBConnectionStateChange, AddressOf OnDatabaseConnectionStateChanged
 
       ' Destroy the station manager.
       mStnMgr.ShutdownRfid()
