@@ -84,7 +84,7 @@ Public Class EditStationsTests
     Assert.Empty(OpeningWindows.Failures)
     Assert.Equal({"Press OK to delete LINE3B."}, shown)
     Assert.Equal("3,1,2", App.Configuration.StationViewOrder)
-    TestData.WaitFor(Function() mForm.dgvStationStatus.Rows.Count = 3, 70000)
+    TestData.WaitFor(Function() mForm.dgvStationStatus.Rows.Count = 3)
     Assert.Equal({"3", "1", "2"}, mForm.dgvStationStatus.Rows.Cast(Of DataGridViewRow)().Select(Function(row) CStr(row.Cells(0).Value)))
 
     OpeningWindows.WhenOpened(
@@ -101,7 +101,7 @@ Public Class EditStationsTests
     Assert.Empty(mFailures)
     Assert.Empty(OpeningWindows.Failures)
     Assert.Null(Stored("3"))
-    TestData.WaitFor(Function() mForm.dgvStationStatus.Rows.Count = 2, 70000)
+    TestData.WaitFor(Function() mForm.dgvStationStatus.Rows.Count = 2)
   End Sub
 
   ''' <summary>Whether the station form takes the entry; Refusal answers the message box it shows.</summary>
@@ -134,6 +134,24 @@ Public Class EditStationsTests
     Assert.Equal({"Station 'LINE2' is already in line '2'", "IP Address: '10.0.0.1' is already in-use by station 'LINE1'"}, shown)
     Assert.True(Accepts(line1, stations, shown, "1", line1.Name, line1.IPAddress))
     Assert.True(Accepts(Nothing, stations, shown, "4", "LINE4", "10.0.0.4"))
+
+    ' A LAN turnstile name is taken, and its lane (the last two characters) only once.
+    stations.Add(New StationMaster With {.LineNumber = "3", .Name = "0188LIN01", .IPAddress = "10.0.0.3"})
+    Assert.True(Accepts(Nothing, stations, shown, "4", "0188LIN02", "10.0.0.4"))
+    Assert.False(Accepts(Nothing, stations, shown, "4", "188LIN01", "10.0.0.4", True))
+    Assert.Equal("Station '0188LIN01' is already in line '01'", shown.Last())
+  End Sub
+
+  <Fact>
+  Public Sub StationCallsWithoutTheirEndpointFailQuietly()
+    Dim endpoint As String = App.Configuration.BaseEndpointName
+    App.Configuration.BaseEndpointName = "NoSuchEndpoint"
+    Try
+      Assert.Null(DBManager.GetStationList())
+      Assert.False(DBManager.DeleteStation("1"))
+    Finally
+      App.Configuration.BaseEndpointName = endpoint
+    End Try
   End Sub
 
   <Fact>

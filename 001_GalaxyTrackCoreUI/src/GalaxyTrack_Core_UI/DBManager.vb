@@ -26,7 +26,7 @@ Public Class DBManager
             cl.Close()
         Catch ex As Exception
             Logger.Instance.WriteToLog(Logger.LogLevel.ERR, "", ex)
-            cl.Abort()
+            If cl IsNot Nothing Then cl.Abort()
             Lst = Nothing
         End Try
 
@@ -46,7 +46,7 @@ Public Class DBManager
             Rtn = cl.UpdateStationMaster(StnInfo)
             cl.Close()
         Catch ex As Exception
-            cl.Abort()
+            If cl IsNot Nothing Then cl.Abort()
             Logger.Instance.WriteToLog(Logger.LogLevel.ERR, "", ex)
         End Try
         Return Rtn
@@ -62,7 +62,7 @@ Public Class DBManager
             cl.Close()
         Catch ex As Exception
             Logger.Instance.WriteToLog(Logger.LogLevel.ERR, "", ex)
-            cl.Abort()
+            If cl IsNot Nothing Then cl.Abort()
         End Try
         Return Rtn
     End Function
@@ -77,7 +77,7 @@ Public Class DBManager
             cl.Close()
         Catch ex As Exception
             Logger.Instance.WriteToLog(Logger.LogLevel.ERR, "", ex)
-            cl.Abort()
+            If cl IsNot Nothing Then cl.Abort()
         End Try
         Return Rtn
     End Function

@@ -7,7 +7,8 @@ Namespace GalaxyTrack_Core_UI
 Public Class frmEditStation
     ''' <summary>
     ''' The name must start with a letter, followed by up to 19 letters, digits, underscores or
-    ''' hyphens. That is 20 characters in total, the same as the text box limit.
+    ''' hyphens. That is 20 characters in total, the same as the text box limit. A LAN turnstile
+    ''' name (regLanTurnstilePattern) is taken as well.
     ''' </summary>
     Private Const regNamePattern As String = "^[A-Za-z][A-Za-z0-9_-]{0,19}$"
     Private Const regLanTurnstilePattern As String = "^0?188LIN[A-Za-z0-9]{2}$"
@@ -104,7 +105,7 @@ Public Class frmEditStation
 
         ' A single digit is required, which matches the one-character limit on the text box.
         FormValidator.AddRegexValidation(txtLineNumber, stationConfig.LineNumber, "^\d$", "Valid number required", True)
-        FormValidator.AddRegexValidation(txtName, stationConfig.Name, regNamePattern, "Valid station name required (max 20 characters)", True)
+        FormValidator.AddRegexValidation(txtName, stationConfig.Name, regNamePattern & "|" & regLanTurnstilePattern, "Valid station name required (max 20 characters)", True)
         txtIPAddress.Text = stationConfig.IPAddress
         FormValidator.AddIPAddressValidation(txtIPAddress, True)
     End Sub
@@ -119,7 +120,7 @@ Public Class frmEditStation
         If Regex.Match(LANTurnstileName, regLanTurnstilePattern).Success Then
 
             ' LAN turnstiles have their last two characters as lane number.
-            lanSuffix = LANTurnstileName.Substring(7)
+            lanSuffix = LANTurnstileName.Substring(LANTurnstileName.Length - 2)
 
             ' Check all stations for duplicates.
             For Each Stn As GalaxyTrackCoreServiceLibrary.StationMaster In _StnList

@@ -386,6 +386,12 @@ Public Class frmMain
 #Region "Event Handlers"
 
     Private Sub HandleAddStation(info As StationInfo)
+        ' A station that the replay after Edit Stations has already shown keeps its one row.
+        If FindDataGridRow(info.LineNumber) IsNot Nothing Then
+            HandleUpdateStation(info)
+            Return
+        End If
+
         ' CreateCells sizes the row to the grid's columns, so cell indexes 0 to 5 are valid before
         ' the row is added.
         Dim row As DataGridViewRow = New DataGridViewRow()
