@@ -63,7 +63,7 @@ Public Class AppConfig
   ''' </summary>
   Protected Overrides Function OnCreateDefaultProvider(sectionName As String, configData As Object) As IConfigurationProvider
     If Not IO.Directory.Exists(GetDataFolder()) Then
-      Dim di = IO.Directory.CreateDirectory(GetDataFolder())
+      IO.Directory.CreateDirectory(GetDataFolder())
     End If
 
     Dim provider = New ConfigurationFileConfigurationProvider(Of AppConfig)()

@@ -38,8 +38,8 @@ Namespace GalaxyTrack_Core_Beldatra
 
 #Region "Declarations"
 
-        Private Shared DBStatusDB As New DatabaseStatus("CreateDB", False, "")
-        Private Shared DBStatusTrkData As New DatabaseStatus("TrackingData", False, "")
+        Private Shared DBStatusDB As New DatabaseStatus(DatabaseNames.CORE, False, "")
+        Private Shared DBStatusTrkData As New DatabaseStatus(DatabaseNames.RECS, False, "")
 
 
 #End Region

@@ -186,7 +186,7 @@ Namespace GalaxyTrack_Core_Beldatra
 
 		Public Sub UpdateStationList() Implements IGalaxyTrackCoreUIService.UpdateStationList
 
-			Dim Result As Boolean = SystemManager.UpdateStationList()
+			SystemManager.UpdateStationList()
 
 		End Sub
 

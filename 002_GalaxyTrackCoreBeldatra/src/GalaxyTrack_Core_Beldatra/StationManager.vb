@@ -21,7 +21,7 @@ Public Class StationManager
     ''' <summary>
     ''' Used as the silence cutoff in CheckForIdleStations: 45000 ms = 45 s.
     ''' </summary>
-    Private Const mStationIdleTimeoutMS As Integer = 45000       ' If no data received from a device for this lomg, ping the station controller
+    Private Const mStationIdleTimeoutMS As Integer = 45000       ' If no data received from a device for this long, ping the station controller
 
     Public Event StationChanged As StationChangedDelegate
     Protected mShutdownInProgress As Boolean
@@ -134,7 +134,7 @@ Public Class StationManager
                 ResetAllStations()
             ElseIf mCheckForIdleStationsEvent.WaitOne(0, True) = True Then
                 ' Check for stations with no traffic in idleTimeoutms 
-                Dim lResetFlag As Boolean = mCheckForIdleStationsEvent.Reset()
+                mCheckForIdleStationsEvent.Reset()
                 CheckForIdleStations()
             ElseIf mExitThreadEvent.WaitOne(0, True) = True Then
                 ' The ThreadMain exited
@@ -142,7 +142,7 @@ Public Class StationManager
             Else
                 ' The index returned by WaitAny is not needed. These are manual-reset events and
                 ' stay set until Reset, so the next pass of the loop finds whichever one fired.
-                Dim lEventSignalled As Integer = WaitHandle.WaitAny(lWaitEventList)
+                WaitHandle.WaitAny(lWaitEventList)
             End If
         Loop
 
@@ -244,7 +244,7 @@ Public Class StationManager
                 End If
             End If
         Catch ex As Exception
-            Log.LogEvent(LogLevel.Error, "Exception in SettingsManager.InitializeAllStations: {0}", ex)
+            Log.LogEvent(LogLevel.Error, "Exception in StationManager.InitializeAllStations: {0}", ex)
             lSuccessFlag = False
         End Try
 
@@ -293,7 +293,7 @@ Public Class StationManager
 
                 ' Remove any stations that no longer exist
                 For Each lStn As StationInfo In lRemovedStns
-                    Dim lResult As Boolean = mStnInfoList.Remove(lStn)
+                    mStnInfoList.Remove(lStn)
                     RaiseEvent StationChanged(StationEventType.Removed, lStn)
                 Next
 
@@ -346,7 +346,7 @@ Public Class StationManager
             End SyncLock
 
         Catch ex As Exception
-            Log.LogEvent(LogLevel.Error, "Exception in SETimeserverManager.CloseAllServers: {0}", ex)
+            Log.LogEvent(LogLevel.Error, "Exception in StationManager.CloseAllStations: {0}", ex)
         End Try
 
     End Sub
@@ -380,7 +380,7 @@ Public Class StationManager
             End SyncLock
 
         Catch ex As Exception
-            Log.LogEvent(LogLevel.Error, "Exception in LookupServerByServerNbr: {0}", ex)
+            Log.LogEvent(LogLevel.Error, "Exception in StationManager.LookupStationByLineNumber: {0}", ex)
         End Try
 
         Return Nothing
@@ -407,7 +407,7 @@ Public Class StationManager
             End SyncLock
 
         Catch ex As Exception
-            Log.LogEvent(LogLevel.Error, "Exception in LookupServerByServerNbr: {0}", ex)
+            Log.LogEvent(LogLevel.Error, "Exception in StationManager.LookupStationByIPAddress: {0}", ex)
         End Try
 
         Return Nothing
@@ -479,7 +479,7 @@ Public Class StationManager
             End SyncLock
 
         Catch ex As Exception
-            Log.LogEvent(LogLevel.Error, "Exception in StationManager.ResetAllStations: {0}", ex)
+            Log.LogEvent(LogLevel.Error, "Exception in StationManager.CheckForIdleStations: {0}", ex)
         End Try
 
     End Sub
@@ -560,7 +560,7 @@ Public Class StationManager
             lStn.StnMaster = StnMaster
         Else
             ' Refresh the station list
-            Dim lFlag As Boolean = mUpdateStationList.Set()
+            mUpdateStationList.Set()
         End If
 
     End Sub
@@ -578,7 +578,7 @@ Public Class StationManager
             RaiseEvent StationChanged(StationEventType.Updated, lStn)
         Else
             ' Refresh the station list
-            Dim lFlag As Boolean = mUpdateStationList.Set()
+            mUpdateStationList.Set()
         End If
 
     End Sub

@@ -20,9 +20,9 @@ Namespace GalaxyTrack_Core_Beldatra
     ''' Shared, so one status per database for the whole process. It reads "Not Connected" until the
     ''' first change event arrives.
     ''' </summary>
-    Private Shared mcstrRecs As DatabaseStatus = New DatabaseStatus(DatabaseNames.RECS, False,
+    Private Shared mRecsStatus As DatabaseStatus = New DatabaseStatus(DatabaseNames.RECS, False,
                                                                     "Not Connected")
-    Private Shared mcstrCore As DatabaseStatus = New DatabaseStatus(DatabaseNames.CORE, False,
+    Private Shared mCoreStatus As DatabaseStatus = New DatabaseStatus(DatabaseNames.CORE, False,
                                                                     "Not Connected")
 
 #End Region
@@ -55,13 +55,11 @@ Namespace GalaxyTrack_Core_Beldatra
     Protected Overrides Sub ThreadMain()
       InitManager()
       Dim EventHandle(0 To 0) As System.Threading.WaitHandle
-      EventHandle(0) = _
-        ShutdownRequest
+      EventHandle(0) = ShutdownRequest
 
       ' WaitAny returns 0 only when ShutdownRequest is signalled and WaitTimeout otherwise, so
       ' this loop wakes every 5000 ms without doing anything until shutdown is requested.
-      While (System.Threading.WaitHandle.WaitAny(EventHandle, SystemManager.WakeUpInterval_ms) <>
-             0)
+      While System.Threading.WaitHandle.WaitAny(EventHandle, WakeUpInterval_ms) <> 0
       End While
 
       ShutdownManager()
@@ -74,10 +72,10 @@ Namespace GalaxyTrack_Core_Beldatra
 
       ' The database handler is attached before these checks, so a status change raised while they
       ' run is recorded.
-      Dim SqlCeOk As Object = GalaxyTrackCoreService.CanOpenSqlCeConnection()
-      Dim SqlOk As Object = GalaxyTrackCoreService.CanOpenSqlConnection()
+      GalaxyTrackCoreService.CanOpenSqlCeConnection()
+      GalaxyTrackCoreService.CanOpenSqlConnection()
       mStnMgr = New StationManager()
-      ' Subscribe before DBInit and UpdateFromDB so station changes raised during the initial load
+      ' Subscribe before DBInit and UpdateStationList so station changes raised during the initial load
       ' reach listeners.
       AddHandler mStnMgr.StationChanged, AddressOf mStnMgr_StationChanged
       mStnMgr.DBInit()
@@ -94,9 +92,9 @@ Namespace GalaxyTrack_Core_Beldatra
     Private Sub OnDatabaseConnectionStateChanged(DatabaseStatus As DatabaseStatus)
       Select Case DatabaseStatus.Database
         Case DatabaseNames.RECS
-          SetProperty(mcstrRecs, DatabaseStatus.IsOpen, DatabaseStatus.ErrMsg)
+          SetProperty(mRecsStatus, DatabaseStatus.IsOpen, DatabaseStatus.ErrMsg)
         Case DatabaseNames.CORE
-          SetProperty(mcstrCore, DatabaseStatus.IsOpen, DatabaseStatus.ErrMsg)
+          SetProperty(mCoreStatus, DatabaseStatus.IsOpen, DatabaseStatus.ErrMsg)
       End Select
 
       RaiseEvent DatabaseConnectionStateChanged(DatabaseStatus)
@@ -143,7 +141,7 @@ Namespace GalaxyTrack_Core_Beldatra
     ''' Always returns a new list in the order RECS, then CORE.
     ''' </summary>
     Public Shared Function GetDatabaseStatus() As List(Of DatabaseStatus)
-      Return New List(Of DatabaseStatus)(New DatabaseStatus() {mcstrRecs, mcstrCore})
+      Return New List(Of DatabaseStatus)(New DatabaseStatus() {mRecsStatus, mCoreStatus})
     End Function
 
     ''' <summary>
@@ -156,7 +154,7 @@ Namespace GalaxyTrack_Core_Beldatra
 
       ' Destroy the station manager.
       mStnMgr.ShutdownRfid()
-      Dim bOK As Boolean = mStnMgr.UnloadStationInfo(True)
+      mStnMgr.UnloadStationInfo(True)
     End Sub
 
     Private NotInheritable Class RunStateBox
@@ -223,7 +221,7 @@ Namespace GalaxyTrack_Core_Beldatra
         If mData Is Nothing Then
           Return mEventCode.ToString()
         Else
-          Return mEventCode.ToString() & "" & mData & ""
+          Return mEventCode.ToString() & mData
         End If
       End Function
     End Class

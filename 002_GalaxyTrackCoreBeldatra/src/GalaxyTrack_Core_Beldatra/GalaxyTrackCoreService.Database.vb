@@ -42,7 +42,7 @@ Namespace GalaxyTrack_Core_Beldatra
             Dim IsOpen As Boolean = False
             Try
                 DbConn.Open()
-                IsOpen = (CInt(DbConn.State) = ConnectionState.Open)
+                IsOpen = (DbConn.State = ConnectionState.Open)
             Catch ex As Exception
                 IsOpen = False
                 ErrMsg = ex.Message()
@@ -61,7 +61,7 @@ Namespace GalaxyTrack_Core_Beldatra
             Dim IsOpen As Boolean = False
             Try
                 DbConn.Open()
-                IsOpen = (CInt(DbConn.State) = ConnectionState.Open)
+                IsOpen = (DbConn.State = ConnectionState.Open)
             Catch ex As Exception
                 IsOpen = False
                 ErrMsg = ex.Message()
@@ -71,7 +71,7 @@ Namespace GalaxyTrack_Core_Beldatra
             Return IsOpen
         End Function
 
-        Friend Shared Function CanOpenSqlCeConnection() As Object
+        Friend Shared Function CanOpenSqlCeConnection() As Boolean
             Dim Result As Boolean = False
             Using conn As SqlCeConnection = New SqlCeConnection(DatabaseHelper.GetSqlCeConnectionString())
                 Dim ErrMsg As String = ""
@@ -80,7 +80,7 @@ Namespace GalaxyTrack_Core_Beldatra
             Return Result
         End Function
 
-        Friend Shared Function CanOpenSqlConnection() As Object
+        Friend Shared Function CanOpenSqlConnection() As Boolean
             Dim Result As Boolean = False
             Using conn As SqlConnection = New SqlConnection(DatabaseHelper.GetSqlConnectionString())
                 Dim ErrMsg As String = ""
