@@ -37,7 +37,7 @@ End Class
 ''' </summary>
 Public NotInheritable Class DatabaseType
   Public Const GalaxyTrack As String = DatabaseNames.CORE
-  Public Const BeldatraOpacity As String = DatabaseNames.RECS
+  Public Const Beldatra As String = DatabaseNames.RECS
 End Class
 
 Public Delegate Sub StationChangedDelegate(EventType As StationEventType, StnInfo As StationInfo)

@@ -112,37 +112,37 @@ Public Class frmEditStation
 
     Private Function ValidateStation() As Boolean
         ' Make sure the LAN turnstile name is unique.
-        Dim LANTurnstileName As String = Trim(UCase(txtName.Text))
+        Dim StationName As String = Trim(UCase(txtName.Text))
         Dim lanSuffix As String
 
         ' A name matching the LAN turnstile pattern is checked only against other turnstiles' lane
         ' suffixes, and this branch never runs the IP address uniqueness check.
-        If Regex.Match(LANTurnstileName, regLanTurnstilePattern).Success Then
+        If Regex.Match(StationName, regLanTurnstilePattern).Success Then
 
             ' LAN turnstiles have their last two characters as lane number.
-            lanSuffix = LANTurnstileName.Substring(LANTurnstileName.Length - 2)
+            lanSuffix = StationName.Substring(StationName.Length - 2)
 
             ' Check all stations for duplicates.
             For Each Stn As GalaxyTrackCoreServiceLibrary.StationMaster In _StnList
-                Dim checkSuffix As String
+                Dim checkName As String
 
                 ' Skip this station if neither are available, and the station being edited.
-                If Stn.Name Is Nothing OrElse LANTurnstileName Is Nothing OrElse IsEditedStation(Stn) Then
+                If Stn.Name Is Nothing OrElse StationName Is Nothing OrElse IsEditedStation(Stn) Then
                     Continue For
                 End If
 
                 ' Ensure correct case and no white space for checking.
-                checkSuffix = Stn.Name.Trim.ToUpper
+                checkName = Stn.Name.Trim.ToUpper
 
                 ' Is the exit toll reader for this turnstile in the same line and lane number as another turnstile?
-                If checkSuffix.Length > 7 AndAlso checkSuffix.StartsWith("0188LIN") Then
+                If checkName.Length > 7 AndAlso checkName.StartsWith("0188LIN") Then
                     ' For example, "0188LINAB" gives lanSuffix "AB", and it clashes with any
                     ' existing "0188LIN" name that also ends in "AB", whatever the rest of that
                     ' name is.
-                    If checkSuffix.Substring(7) = lanSuffix Then
+                    If checkName.Substring(7) = lanSuffix Then
                         ' The station is in the same line and lane number as an existing entry.
                         MessageBox.Show(String.Format("Station '{0}' is already in line '{1}'",
-                                                      checkSuffix, _
+                                                      checkName, _
                                                       lanSuffix),
                                         "Station Entry Error",
                                         MessageBoxButtons.OK,
@@ -154,21 +154,21 @@ Public Class frmEditStation
         Else
             ' Check all stations for duplicates.
             For Each Stn As GalaxyTrackCoreServiceLibrary.StationMaster In _StnList
-                Dim checkSuffix As String
+                Dim checkName As String
 
                 ' Skip this station if neither are available, and the station being edited.
-                If Stn.Name Is Nothing OrElse LANTurnstileName Is Nothing OrElse IsEditedStation(Stn) Then
+                If Stn.Name Is Nothing OrElse StationName Is Nothing OrElse IsEditedStation(Stn) Then
                     Continue For
                 End If
 
                 ' Ensure correct case and no white space for checking.
-                checkSuffix = Stn.Name.Trim.ToUpper
+                checkName = Stn.Name.Trim.ToUpper
 
                 ' Is this equal to a non-turnstile station? Allow turnstiles to be equal.
-                If checkSuffix = LANTurnstileName Then
+                If checkName = StationName Then
                     ' The station is in the same line and lane number as an existing entry.
                     MessageBox.Show(String.Format("Station '{0}' is already in line '{1}'",
-                                                  checkSuffix, Stn.LineNumber),
+                                                  checkName, Stn.LineNumber),
                             "Station Entry Error",
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Error)
@@ -182,7 +182,7 @@ Public Class frmEditStation
             ' An empty IP address skips the uniqueness check entirely.
             If IPAddress IsNot Nothing AndAlso IPAddress.Length > 0 Then
                 For Each Stn As GalaxyTrackCoreServiceLibrary.StationMaster In _StnList
-                    Dim checkSuffix As String
+                    Dim checkName As String
                     Dim StationIP As String
 
                     ' Skip this station if neither are available.
@@ -191,13 +191,13 @@ Public Class frmEditStation
                     End If
 
                     ' Ensure correct case and no white space for checking.
-                    checkSuffix = Stn.Name.Trim.ToUpper
+                    checkName = Stn.Name.Trim.ToUpper
                     StationIP = Stn.IPAddress.Trim
 
                     ' Is this equal to a non-turnstile station? Allow turnstiles to be equal.
-                    If checkSuffix <> LANTurnstileName AndAlso StationIP = IPAddress Then
-                        Dim reply As DialogResult = MessageBox.Show(String.Format("IP Address: '{0}' is already in-use by station '{1}'",
-                                                                                  IPAddress, checkSuffix),
+                    If checkName <> StationName AndAlso StationIP = IPAddress Then
+                        MessageBox.Show(String.Format("IP Address: '{0}' is already in-use by station '{1}'",
+                                                                                  IPAddress, checkName),
                             "Confirm",
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Question)

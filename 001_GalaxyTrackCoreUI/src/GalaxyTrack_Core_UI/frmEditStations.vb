@@ -2,7 +2,7 @@ Imports GalaxyTrackCoreServiceLibrary
 
 Namespace GalaxyTrack_Core_UI
 ''' <summary>
-''' Station list dialog. Add, edit and delete go to the database at once through DBMan. The display
+''' Station list dialog. Add, edit and delete go to the database at once through DBManager. The display
 ''' order is only written to the configuration when the form closes.
 ''' </summary>
 Public Class frmEditStations
@@ -93,9 +93,7 @@ Public Class frmEditStations
     End Sub
 
     Private Sub lvwStations_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lvwStations.KeyDown
-        Dim key As Keys = e.KeyCode
-
-        Select Case key
+        Select Case e.KeyCode
 
             Case Keys.Enter
                 'Edit

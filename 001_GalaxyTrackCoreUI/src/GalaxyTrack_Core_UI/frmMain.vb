@@ -14,7 +14,7 @@ Public Class frmMain
     ''' must stay equal.
     ''' </summary>
     Private Const SERVICE As String = "GalaxyTrack Core - Beldatra"
-    Private Const gDB_TT As String = "GalaxyTrack DB"
+    Private Const GALAXY_DB As String = "GalaxyTrack DB"
     Private serviceMonitor1 As ServiceMonitor
 
 #Region " System Tray Members "
@@ -134,7 +134,7 @@ Public Class frmMain
         Dim frmEditStns As frmEditStations = frmEditStations.GetInstance
         Try
 
-            Dim result As DialogResult = frmEditStns.ShowDialog()
+            frmEditStns.ShowDialog()
 
             If (frmEditStns.StnViewOrderChanged) Then
                 OrderDataGridRows()
@@ -210,12 +210,12 @@ Public Class frmMain
     ''' with BeginInvoke so the grid is only touched on the UI thread. Any exception is swallowed,
     ''' so one bad event cannot end the listener.
     ''' </summary>
-    Private Sub StationChangedHandler(c As StationEventType, info As StationInfo)
+    Private Sub StationChangedHandler(eventType As StationEventType, info As StationInfo)
         Try
             If (Me.InvokeRequired) Then
-                Dim result As IAsyncResult = Me.BeginInvoke(New StationChangedDelegate(AddressOf StationChangedHandler), c, info)
+                Me.BeginInvoke(New StationChangedDelegate(AddressOf StationChangedHandler), eventType, info)
             Else
-                Select Case (c)
+                Select Case (eventType)
                     Case StationEventType.Added
                         HandleAddStation(info)
                     Case StationEventType.Online
@@ -240,14 +240,14 @@ Public Class frmMain
     Private Sub DatabaseStateChangedHandler(dbStatus As DatabaseStatus)
         Try
             If (Me.InvokeRequired) Then
-                Dim result As IAsyncResult = Me.BeginInvoke(New DatabaseStateChangedDelegate(AddressOf DatabaseStateChangedHandler), dbStatus)
+                Me.BeginInvoke(New DatabaseStateChangedDelegate(AddressOf DatabaseStateChangedHandler), dbStatus)
             Else
 
                 Select Case (dbStatus.Database)
                     Case DatabaseType.GalaxyTrack
-                        ToolDatabaseStatus(tsslGalaxyDBStatus, gDB_TT, dbStatus.IsOpen)
+                        ToolDatabaseStatus(tsslGalaxyDBStatus, GALAXY_DB, dbStatus.IsOpen)
 
-                    Case DatabaseType.BeldatraOpacity
+                    Case DatabaseType.Beldatra
                         ToolDatabaseStatus(tsslBeldatraDBStatus, "Beldatra DB", dbStatus.IsOpen)
                 End Select
             End If
@@ -263,7 +263,7 @@ Public Class frmMain
     ''' </summary>
     Private Sub ServiceStatusChanged(serviceName As String, status As ServiceControllerStatus)
         If (Me.InvokeRequired) Then
-            Dim result As IAsyncResult = Me.BeginInvoke(New ServiceMonitor.StatusChangedDelegate(AddressOf ServiceStatusChanged), serviceName, status)
+            Me.BeginInvoke(New ServiceMonitor.StatusChangedDelegate(AddressOf ServiceStatusChanged), serviceName, status)
             Return
         End If
 
@@ -295,12 +295,10 @@ Public Class frmMain
                 ' is less likely to re-add rows to a stopped display.
                 dgvStationStatus.Rows.Clear()
                 ToolStatus(tsslHostServiceStatus, "Host Service", False)
-                ToolDatabaseStatus(tsslGalaxyDBStatus, gDB_TT, False)
+                ToolDatabaseStatus(tsslGalaxyDBStatus, GALAXY_DB, False)
                 ToolDatabaseStatus(tsslBeldatraDBStatus, "Beldatra DB", False)
 
-                Dim tts(0) As ThreadManager
-                tts(0) = client
-                ThreadManager.StopThreads(1000, tts)
+                ThreadManager.StopThreads(1000, {client})
         End Select
     End Sub
 
@@ -353,7 +351,7 @@ Public Class frmMain
         If serviceMonitor1 Is Nothing Then
             ' The labels start as closed/disconnected and show that until the first status event
             ' arrives.
-            ToolDatabaseStatus(tsslGalaxyDBStatus, gDB_TT, False)
+            ToolDatabaseStatus(tsslGalaxyDBStatus, GALAXY_DB, False)
             ToolDatabaseStatus(tsslBeldatraDBStatus, "Beldatra DB", False)
             ToolStatus(tsslHostServiceStatus, "Host Service", False)
 
@@ -373,10 +371,7 @@ Public Class frmMain
             RemoveHandler GalaxyTrackCoreUIClientControl.DatabaseStateChanged, AddressOf DatabaseStateChangedHandler
         End If
 
-        Dim tts(1) As ThreadManager
-        tts(0) = client
-        tts(1) = serviceMonitor1
-        ThreadManager.StopThreads(1000, tts)
+        ThreadManager.StopThreads(1000, {client, serviceMonitor1})
 
         Logger.WriteLine(LogLevel.CallTrace, "GalaxyTrack Core UI stopped, version {0}", Assembly.GetEntryAssembly().GetName().Version)
     End Sub
@@ -401,7 +396,7 @@ Public Class frmMain
 
         SetDataGridRowColumns(row, info)
 
-        Dim lineCount As Integer = dgvStationStatus.Rows.Add(row)
+        dgvStationStatus.Rows.Add(row)
 
         ' Each insert re-applies the configured order, so a new station lands in its configured
         ' position.
@@ -450,7 +445,7 @@ Public Class frmMain
         ' handlers, which blank them.
         Dim row As DataGridViewRow = FindDataGridRow(info.LineNumber)
         If (row IsNot Nothing) Then
-            UpdateClass(row, info.StnMaster)
+            UpdateStationMasterCells(row, info.StnMaster)
             FormatDataGridViewStnStatus(row, info.StnStatus)
         End If
 
@@ -462,7 +457,7 @@ Public Class frmMain
     ''' </summary>
     Private Sub SetDataGridRowColumns(row As DataGridViewRow, info As StationInfo)
         ' Row color is set elsewhere.
-        UpdateClass(row, info.StnMaster)
+        UpdateStationMasterCells(row, info.StnMaster)
         SetImageDataGridViewCell(row, info)
 
         If (info.IsEnabled) Then
@@ -476,7 +471,7 @@ Public Class frmMain
     ''' A Nothing master leaves the line, name and address cells as they were. Row.Tag mirrors the
     ''' line number.
     ''' </summary>
-    Private Sub UpdateClass(row As System.Windows.Forms.DataGridViewRow, stnMaster As StationMaster)
+    Private Sub UpdateStationMasterCells(row As System.Windows.Forms.DataGridViewRow, stnMaster As StationMaster)
         If (stnMaster IsNot Nothing) Then
             Me.SuspendLayout()
             row.Tag = stnMaster.LineNumber
@@ -540,9 +535,7 @@ Public Class frmMain
         ' 1,2,3 with order "3,1" gives 3,1,2. Numbers with no row are skipped, and an empty order
         ' changes nothing.
         Dim order As String = App.Configuration.StationViewOrder
-        Dim separators(0) As Char
-        separators(0) = ","c
-        Dim lineNumbers As List(Of String) = New List(Of String)(order.Split(separators, StringSplitOptions.RemoveEmptyEntries))
+        Dim lineNumbers As List(Of String) = New List(Of String)(order.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries))
         Dim position As Integer = 0
         For index As Integer = 0 To lineNumbers.Count - 1
             Dim lineNumber As String = lineNumbers(index)
@@ -669,7 +662,7 @@ Public Class frmMain
         App.Configuration.MinimizeToSysTray = Me.MinimizeToSysTray
 
         ' The result of the write is not checked, so a failed save is silent.
-        Dim result As Boolean = App.Configuration.Write()
+        App.Configuration.Write()
 
     End Sub
 
