@@ -605,19 +605,19 @@ Public Class frmMain
 
 #Region " Beldatra Imaging Add "
 
-    Private Sub ToolDatabaseStatus(statusLabel As ToolStripStatusLabel, image As String, isOpen As Boolean)
+    Private Sub ToolDatabaseStatus(statusLabel As ToolStripStatusLabel, caption As String, isOpen As Boolean)
         Me.SuspendLayout()
         If (isOpen) Then
-            statusLabel.Text = image & " is open"
+            statusLabel.Text = caption & " is open"
             statusLabel.ForeColor = Color.Black
             statusLabel.BackColor = Color.LightGreen
             statusLabel.ToolTipText = Nothing
             statusLabel.Enabled = True
         Else
-            statusLabel.Text = image & " is closed"
+            statusLabel.Text = caption & " is closed"
             statusLabel.ForeColor = Color.White
             statusLabel.BackColor = Color.Red
-            statusLabel.ToolTipText = String.Concat("Unable to open the ", image, " database.")
+            statusLabel.ToolTipText = String.Concat("Unable to open the ", caption, " database.")
             statusLabel.Enabled = False
         End If
         Me.ResumeLayout()
@@ -625,16 +625,16 @@ Public Class frmMain
         Me.Refresh()
     End Sub
 
-    Private Sub ToolStatus(statusLabel As ToolStripStatusLabel, image As String, isOpen As Boolean)
+    Private Sub ToolStatus(statusLabel As ToolStripStatusLabel, caption As String, isOpen As Boolean)
         Me.SuspendLayout()
         If (isOpen) Then
-            statusLabel.Text = image & " is connected"
+            statusLabel.Text = caption & " is connected"
             statusLabel.ForeColor = Color.Black
             statusLabel.BackColor = Color.LightGreen
             statusLabel.ToolTipText = Nothing
             statusLabel.Enabled = True
         Else
-            statusLabel.Text = image & " is disconnected"
+            statusLabel.Text = caption & " is disconnected"
             statusLabel.ForeColor = Color.White
             statusLabel.BackColor = Color.Red
             statusLabel.Enabled = False
