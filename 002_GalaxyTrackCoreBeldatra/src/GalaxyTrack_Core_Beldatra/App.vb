@@ -16,7 +16,7 @@ Public Class App
       ' yields the path of the file that failed to load.
       Dim fname As String = CType(Configuration.Provider, ConfigurationFileConfigurationProvider(Of AppConfig)).ConfigurationFile
       Dim folder As String = IO.Path.GetDirectoryName(fname)
-      Dim backupFile As String = IO.Path.Combine(folder, String.Format("{0}_corrupt_{1}.config", "GalaxyTrackCore", DateTime.Now.ToString("yyyyMMdd_HHmmss")))
+      Dim backupFile As String = IO.Path.Combine(folder, String.Format("{0}_corrupt_{1}.config", AppConfig.AppName, DateTime.Now.ToString("yyyyMMdd_HHmmss")))
       ' Moving the file aside keeps the retry from reading it again; if the retry also throws, App
       ' fails type initialization.
       IO.File.Move(fname, backupFile)

@@ -10,7 +10,7 @@ Public Class AppConfig
   Inherits AppConfiguration
 
   ''' <summary>
-  ''' App.vb repeats this literal in the corrupt-file backup name; keep both equal.
+  ''' Names the settings file and, in App.vb, the corrupt-file backup.
   ''' </summary>
   Friend Const AppName As String = "GalaxyTrackCore"
   Friend Const DataFolderName As String = "RenleTro\GalaxyTrack Core - Beldatra"
