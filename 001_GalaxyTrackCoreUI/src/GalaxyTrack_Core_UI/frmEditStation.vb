@@ -197,7 +197,7 @@ Public Class frmEditStation
                     ' Is this equal to a non-turnstile station? Allow turnstiles to be equal.
                     If checkName <> StationName AndAlso StationIP = IPAddress Then
                         MessageBox.Show(String.Format("IP Address: '{0}' is already in-use by station '{1}'",
-                                                                                  IPAddress, checkName),
+                                                      IPAddress, checkName),
                             "Confirm",
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Question)
