@@ -130,7 +130,7 @@ Public Class GalaxyTrackCoreUIClientControl
         Else
           mChannel.GetVersion()
         End If
-      Catch ex As Exception When TypeOf ex Is CommunicationException OrElse TypeOf ex Is TimeoutException
+      Catch ex As Exception When TypeOf ex Is CommunicationException OrElse TypeOf ex Is TimeoutException OrElse TypeOf ex Is Net.Sockets.SocketException
         Dim wasConnected As Boolean = mConnected
         Disconnect()
         If wasConnected Then RaiseEvent ConnectionStatusChanged(Me, False)

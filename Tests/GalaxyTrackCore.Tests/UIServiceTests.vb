@@ -43,6 +43,27 @@ Public Class UIServiceTests
   End Sub
 
   <Fact>
+  Public Sub AClientKeepsTryingWhereNothingListens()
+    Dim reports As New Concurrent.ConcurrentQueue(Of Boolean)
+    Dim client As New GalaxyTrackCoreUIClientControl("net.tcp://127.0.0.1:14299/GalaxyTrackCoreUIService")
+    AddHandler client.ConnectionStatusChanged, Sub(sender, isConnected) reports.Enqueue(isConnected)
+    Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 14299)
+    Try
+      client.StartMonitor()
+      Threading.Thread.Sleep(5000)
+      Assert.Empty(reports)
+      ' Its thread still runs: a port that opens later is tried at one of the next intervals.
+      listener.Start()
+      Dim accepted As Threading.Tasks.Task(Of Net.Sockets.TcpClient) = listener.AcceptTcpClientAsync()
+      Assert.True(accepted.Wait(5000))
+      accepted.Result.Close()
+    Finally
+      listener.Stop()
+      GalaxyTrackCoreUIClientControl.StopThreads(1000, {client})
+    End Try
+  End Sub
+
+  <Fact>
   Public Sub StationListCallsInsertUpdateAndDeleteStations()
     Dim client As New GalaxyTrackCoreUIClient(New InstanceContext(New GalaxyTrackCoreService()), "NetTcpBinding_IGalaxyTrackCoreUIService")
     Try
